@@ -1347,7 +1347,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
             If objInv.UpdateDocDetailForRODocument(docData, indexList, materialId, Amount, UnitId, divPrice, discountAmount, discountPercent, vatType, resultText) <> True Then
                 Return False
             Else
-                objDB.sqlExecute("update docdetail set productnetprice=" & MaterialNetPrice & " where DocDetailID=" & (indexList + 1) & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
+                objDB.sqlExecute("update docdetail set productnetprice=" & MaterialNetPrice & " where DocDetailID=" & docData.DocDetailList(indexList).DocDetailID & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
                 Return True
             End If
         Else

@@ -1,0 +1,3 @@
+Public Class UserControl_Footer
+    Inherits System.Web.UI.UserControl
+End Class
