@@ -12,7 +12,7 @@ INSERT INTO staffrole (StaffRoleID, StaffRoleName, DefaultInventoryID, CanPODocu
 INSERT INTO staffroleinventory (StaffRoleID, InventoryID) VALUES (1, 1), (1, 2), (1, 3), (2, 1), (2, 2);
 
 INSERT INTO staffs (StaffID, StaffRoleID, StaffFirstName, StaffLastName) VALUES
-  (1, 1, 'Somchai', 'Jaidee'), (2, 2, 'Suda', 'Rakdee');
+  (1, 1, 'Somchai', 'Jaidee'), (2, 2, 'Suda', 'Rakdee'), (3, 2, 'Malee', 'Srisuk');
 
 INSERT INTO materials (MaterialID, MaterialCode, MaterialName) VALUES
   (1, 'M001', 'Sugar'), (2, 'M002', 'Fresh milk'), (3, 'M003', 'Coffee beans');
