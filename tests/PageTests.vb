@@ -85,6 +85,7 @@ Public Class PageTests
         Assert.Equal("20.00", b.Text("lbMaterialCost"))
         Assert.Equal("1", b.Value("ddlUnit"))
         Assert.Equal("90.00", b.Value("txtAmount"))
+        Assert.Contains("this.disabled=true;", b.Tag("btnSaveMaterial"))
 
         b.Post("txtCode", "txtCode", "NO-SUCH-CODE")
         Assert.Equal("No Data", b.Text("lbMaterialName"))
@@ -200,6 +201,9 @@ Public Class PageTests
     Public Sub CancelsADocumentAndItsAdjustment()
         Dim b As Browser = Browser.SignIn(1).NewWorkingDocument().AddLine("M003", "4", "2000").Post("btnAppove").Post("btnCancelDocment")
         Assert.Equal("Cancelled", b.Text("lbDocumentStatus"))
+        Assert.Contains("Created by: </span><span>Somchai  Jaidee", b.Html)
+        Assert.Contains("Approve by: </span><span>Somchai  Jaidee", b.Html)
+        Assert.Contains("Cancel by: </span><span>Somchai  Jaidee", b.Html)
         Assert.Equal(99, CInt(Header(b)("DocumentStatus")))
         Assert.Equal(99, CInt(Browser.Rows("SELECT DocumentStatus FROM document WHERE DocumentTypeID=53 AND DocumentIDRef=@p0", b.Query("DocumentID")).Rows(0)(0)))
     End Sub
