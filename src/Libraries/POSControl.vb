@@ -29,7 +29,6 @@ Namespace POSMySQL.POSControl
             For i As Integer = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))
             Next
-            If cnn.State <> ConnectionState.Open Then cnn.Open()
             Return cmd
         End Function
     End Class

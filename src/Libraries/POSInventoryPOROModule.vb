@@ -22,7 +22,6 @@ Namespace POSInventoryPOROModule
     Public Class DocDetail_Data
         Public DocDetailID As Integer
         Public AdjustLinkGroup As Integer
-        Public MaterialID As Integer
         Public MaterialCode As String = ""
         Public MaterialName As String = ""
         Public Amount As Decimal
@@ -139,7 +138,7 @@ Namespace POSInventoryPOROModule
                 .ApproveDocStaffID = CInt(r("ApproveStaffID")), .CancelStaffID = CInt(r("CancelStaffID"))}
             For Each l As DataRow In db.List("SELECT dd.*, m.MaterialCode, m.MaterialName FROM docdetail dd INNER JOIN materials m ON dd.ProductID=m.MaterialID WHERE dd.DocumentID=@p0 AND dd.ShopID=@p1 ORDER BY dd.DocDetailID", cnn, docID, shopID).Rows
                 docData.DocDetailList.Add(New DocDetail_Data With {
-                    .DocDetailID = CInt(l("DocDetailID")), .AdjustLinkGroup = CInt(l("AdjustLinkGroup")), .MaterialID = CInt(l("ProductID")),
+                    .DocDetailID = CInt(l("DocDetailID")), .AdjustLinkGroup = CInt(l("AdjustLinkGroup")),
                     .MaterialCode = l("MaterialCode").ToString(), .MaterialName = l("MaterialName").ToString(),
                     .Amount = CDec(l("ProductAmount")), .MaterialNetPrice = CDec(l("ProductNetPrice")), .UnitID = CInt(l("UnitID")),
                     .UnitName = l("UnitName").ToString(), .ExtraText1 = l("ExtraText1").ToString(), .ExtraText2 = l("ExtraText2").ToString()})
