@@ -71,11 +71,12 @@ CONF
 }
 
 stop() {
-  [ -f "$RUN/nginx.pid" ] && nginx -c "$RUN/nginx.conf" -p "$RUN" -s stop 2>/dev/null || true
-  [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
-  [ -f "$RUN/db/pid" ] && kill "$(cat "$RUN/db/pid")" 2>/dev/null || true
+  local pids=() f
+  for f in "$RUN/nginx.pid" "$RUN/fastcgi.pid" "$RUN/db/pid"; do [ -f "$f" ] && pids+=("$(cat "$f")"); done
+  [ ${#pids[@]} -gt 0 ] || return 0
+  kill "${pids[@]}" 2>/dev/null || true
+  for _ in $(seq 60); do kill -0 "${pids[@]}" 2>/dev/null || break; sleep 0.5; done
   rm -f "$RUN/nginx.pid" "$RUN/fastcgi.pid"
-  sleep 2
 }
 
 start() {
