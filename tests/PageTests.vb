@@ -257,6 +257,7 @@ Public Class PageTests
     Public Sub WindowButtonsOpenTheirWindowWithTheDocument()
         Dim b As Browser = Browser.SignIn(1).NewWorkingDocument()
         Dim ids As String = "DocumentID=" & b.Query("DocumentID") & "&DocumentShopID=" & b.Query("DocumentShopID")
+        Assert.DoesNotContain("display:none", b.Tag("btnSearchRequestDocument"))
         For Each window As String() In {({"btnSeachDocument", "SearchDocument.aspx?RequestFormID="}), ({"btnSearchRequestDocument", "SearchDocumentPrefinish.aspx?Action=4&"}),
                                          ({"btnSearchMaterial", "SearchMaterials.aspx?Action=2&"}), ({"btnCreateDocumentfromTemplate", "SummaryAddReduceMonthlyStockAndCost_New.aspx?Load=4&"}),
                                          ({"btnPrint", "Report/CRReportTransferWithCostDocument.aspx?ViewRPT=1&"})}

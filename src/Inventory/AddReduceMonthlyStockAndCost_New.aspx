@@ -20,7 +20,7 @@
     <div class="buttons">
         <button id="btnCreateDocument" runat="server" type="button" />
         <button id="btnCreateDocumentfromTemplate" runat="server" type="button" />
-        <button id="btnSearchRequestDocument" runat="server" type="button" style="display:none">Search Request Document</button>
+        <button id="btnSearchRequestDocument" runat="server" type="button">Search Request Document</button>
         <button id="btnSeachDocument" runat="server" type="button" />
         <button id="btnSave" runat="server" type="button" validationgroup="SaveDocument" />
         <button id="btnTemplate" runat="server" type="button" style="display:none">Template</button>
