@@ -1302,7 +1302,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                 End If
 
 
-                objInv.AddDocDetailForRODocument(docData, materialId, CDec(Amount), UnitId, CDec(divPrice), 0D, 0D, 0, resultText)
+                If objInv.AddDocDetailForRODocument(docData, materialId, CDec(Amount), UnitId, CDec(divPrice), 0D, 0D, 0, resultText) <> True Then Return False
 
                 dtMaxDocdetailID = objDB.List("SELECT MAX(docdetailid)as maxDocdetailID FROM docdetail WHERE DocumentID=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
                 Dim extraParams As New Dictionary(Of String, Object)
@@ -1747,7 +1747,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                 End If
             End If
         Catch ex As Exception
-
+            Me.msgResponse.Text = ex.Message
         End Try
     End Sub
 
@@ -1957,14 +1957,17 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
 
                     Next
                     If Not sqlUpdate.ToString = "" Then
-                        objDB.sqlExecute("delete FROM docdetail WHERE DocumentID=" & docData.DocumentID & " AND ShopID=" & docData.DocumentShopID & " AND docdetailid=adjustlinkgroup", objCnn)
-                        ExecuteWithParameters(sqlUpdate.ToString, insertParams)
-                        objDB.sqlExecute("update document set updatedate=" & Utilitys.FormatDateTime(Date.Now) & " WHERE DocumentID=" & docData.DocumentID & " AND ShopID=" & docData.DocumentShopID, objCnn)
+                        Using tran As MySqlTransaction = objCnn.BeginTransaction()
+                            objDB.sqlExecute("delete FROM docdetail WHERE DocumentID=" & docData.DocumentID & " AND ShopID=" & docData.DocumentShopID & " AND docdetailid=adjustlinkgroup", objCnn)
+                            ExecuteWithParameters(sqlUpdate.ToString, insertParams)
+                            objDB.sqlExecute("update document set updatedate=" & Utilitys.FormatDateTime(Date.Now) & " WHERE DocumentID=" & docData.DocumentID & " AND ShopID=" & docData.DocumentShopID, objCnn)
+                            tran.Commit()
+                        End Using
                         Me.lbCheckCountingStock.Text = "ปรับปรุ่งเรียบร้อยแล้ว"
                     End If
                 End If
             Catch ex As Exception
-
+                Me.lbCheckCountingStock.Text = ex.Message
             End Try
         End If
     End Sub
