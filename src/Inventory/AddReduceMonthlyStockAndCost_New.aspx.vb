@@ -43,18 +43,6 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
     Dim IPServer As String = ""
     Dim DBName As String = ""
     Dim ReceiveSetting As New ClsWebInventory.PropertyValue_Data
-    Protected ReadOnly Property Profile() As System.Web.Profile.DefaultProfile
-        Get
-            Return Context.Profile
-        End Get
-    End Property
-
-    Protected ReadOnly Property ApplicationInstance() As System.Web.HttpApplication
-        Get
-            Return Context.ApplicationInstance
-        End Get
-    End Property
-
     Public Enum FocusControl
         Initail = -1
         Code = 0
