@@ -962,52 +962,51 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
         Dim selectUnitID As Integer = 0
         Dim selectCost As Decimal = 0D
 
-        Dim dtMmaterialBeginingStock As New DataTable
-        Dim dtMmaterialCostBeginingStock As New DataTable
+        Dim dtMaterialCostBeginingStock As New DataTable
+        Dim dtMaterialBeginingStock As New DataTable
 
 
-        Dim ddate As DateTime = Now.AddYears(0)
+        Dim ddate As DateTime = Now
         Dim fddate As DateTime = New Date(ddate.AddMonths(-1).Year, ddate.AddMonths(-1).Month, 1)
 
         Dim newBeginStockDate As New Date(fddate.Year, fddate.Month, fddate.Day)
         Dim newEndStockDate As New Date(fddate.Year, fddate.Month, Date.DaysInMonth(fddate.Year, fddate.Month))
 
 
-        Dim MaterialBeginingStock As Decimal = 0
+        Dim MaterialCostBeginingStock As Decimal = 0
 
         Try
-            dtMmaterialBeginingStock = ClsWebInventory.Documents.CreateDummyEndingStockAddCostByMaterial(objDB, objCnn, newBeginStockDate, newEndStockDate, docData.DocumentShopID, materialID)
-            dtMmaterialCostBeginingStock = ClsWebInventory.Documents.CreateDummyEndingStockByMaterial(objDB, objCnn, newBeginStockDate, newEndStockDate, docData.DocumentShopID, materialID)
+            dtMaterialCostBeginingStock = ClsWebInventory.Documents.CreateDummyEndingStockAddCostByMaterial(objDB, objCnn, newBeginStockDate, newEndStockDate, docData.DocumentShopID, materialID)
+            dtMaterialBeginingStock = ClsWebInventory.Documents.CreateDummyEndingStockByMaterial(objDB, objCnn, newBeginStockDate, newEndStockDate, docData.DocumentShopID, materialID)
         Catch ex As Exception
 
         End Try
 
-        Dim MySql As String = ""
+        Dim myFilter As String = ""
 
         Dim MaterialStock As Decimal = 0
         Dim MaterialAmountBeginingStock As Decimal = 0
 
-        Dim Unit As String = "", Price_ As String = ""
         Dim UnitQTY As Decimal = 0
         Dim UnitQTY2 As Decimal = 0
 
-        If dtMmaterialBeginingStock.Rows.Count > 0 Then
-            MySql = "productid=" & materialID
+        If dtMaterialCostBeginingStock.Rows.Count > 0 Then
+            myFilter = "productid=" & materialID
             Dim rowid As DataRow()
-            rowid = dtMmaterialBeginingStock.Select(MySql)
+            rowid = dtMaterialCostBeginingStock.Select(myFilter)
             If rowid.GetUpperBound(0) >= 0 Then
-                MaterialBeginingStock = rowid(0).Item("netprice")
+                MaterialCostBeginingStock = rowid(0).Item("netprice")
                 UnitQTY = rowid(0).Item("qty")
             End If
         Else
-            MaterialBeginingStock = 0D
+            MaterialCostBeginingStock = 0D
             UnitQTY = 0D
         End If
 
-        If dtMmaterialCostBeginingStock.Rows.Count > 0 Then
-            MySql = "productid=" & materialID
+        If dtMaterialBeginingStock.Rows.Count > 0 Then
+            myFilter = "productid=" & materialID
             Dim rowid As DataRow()
-            rowid = dtMmaterialCostBeginingStock.Select(MySql)
+            rowid = dtMaterialBeginingStock.Select(myFilter)
             If rowid.GetUpperBound(0) >= 0 Then
                 MaterialAmountBeginingStock = rowid(0).Item("qty")
             End If
@@ -1033,16 +1032,16 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                         MaterialStock = (MaterialAmountBeginingStock * listUnit_Data(i).UnitLargeRatio) / listUnit_Data(i).UnitSmallRatio
                         UnitQTY2 = (UnitQTY * listUnit_Data(i).UnitLargeRatio) / listUnit_Data(i).UnitSmallRatio
 
-                        Unit = "<span style=""color:blue;"">" & MaterialStock.ToString("###0.00", InvC) & " " & listUnit_Data(i).UnitLargeName & "</span>"
+                        unInStock = "<span style=""color:blue;"">" & MaterialStock.ToString("###0.00", InvC) & " " & listUnit_Data(i).UnitLargeName & "</span>"
                         hdfStockOnHand.Value = MaterialStock
 
                         If UnitQTY2 > 0D Then
-                            listCost = MaterialBeginingStock / UnitQTY2
+                            listCost = MaterialCostBeginingStock / UnitQTY2
                         Else
-                            listCost = MaterialBeginingStock
+                            listCost = MaterialCostBeginingStock
                         End If
 
-                        Price_ = "<span style=""color:blue;"">" & listCost.ToString("###0.00", InvC) & "</span>"
+                        price = "<span style=""color:blue;"">" & listCost.ToString("###0.00", InvC) & "</span>"
 
 
                         Me.txtAmount.Text = MaterialStock.ToString("###0.00", InvC)
@@ -1060,15 +1059,15 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                         MaterialStock = (MaterialAmountBeginingStock * listUnit_Data(i).UnitLargeRatio) / listUnit_Data(i).UnitSmallRatio
                         UnitQTY2 = (UnitQTY * listUnit_Data(i).UnitLargeRatio) / listUnit_Data(i).UnitSmallRatio
 
-                        Unit = "<span style=""color:blue;"">" & MaterialStock.ToString("###0.00", InvC) & " " & listUnit_Data(i).UnitLargeName & "</span>"
+                        unInStock = "<span style=""color:blue;"">" & MaterialStock.ToString("###0.00", InvC) & " " & listUnit_Data(i).UnitLargeName & "</span>"
                         hdfStockOnHand.Value = MaterialStock
 
                         If UnitQTY2 > 0D Then
-                            listCost = MaterialBeginingStock / UnitQTY2
+                            listCost = MaterialCostBeginingStock / UnitQTY2
                         Else
-                            listCost = MaterialBeginingStock
+                            listCost = MaterialCostBeginingStock
                         End If
-                        Price_ = "<span style=""color:blue;"">" & listCost.ToString("###0.00", InvC) & "</span>"
+                        price = "<span style=""color:blue;"">" & listCost.ToString("###0.00", InvC) & "</span>"
 
                         Me.txtAmount.Text = MaterialStock.ToString("###0.00", InvC)
                         Dim totalPrice As Decimal = MaterialStock * listCost
@@ -1088,8 +1087,8 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
         If selectUnitID > 0 Then
             ddlUnit.SelectedValue = selectUnitID
         End If
-        lbMaterialStock.Text = Unit
-        lbMaterialCost.Text = Price_
+        lbMaterialStock.Text = unInStock
+        lbMaterialCost.Text = price
         lbMaterialName.Text = lbMaterialName.Text
         hdfMaterialID.Value = materialID
 
