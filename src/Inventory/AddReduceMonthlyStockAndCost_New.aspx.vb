@@ -401,8 +401,8 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                         selMaterialCode = docData.DocDetailList(i).MaterialCode
 
                         selUnitID = docData.DocDetailList(i).UnitID
-                        selAmount = CDec(CDec(docData.DocDetailList(i).Amount).ToString("###0.00", InvC))
-                        selPrice = CDec(CDec(objDocData.DocDetailList(i).MaterialNetPrice).ToString("###0.00", InvC))
+                        selAmount = CDec(docData.DocDetailList(i).Amount.ToString("###0.00", InvC))
+                        selPrice = CDec(objDocData.DocDetailList(i).MaterialNetPrice.ToString("###0.00", InvC))
                         countRow = -1
                         Me.hdfIndexList.Value = i
                     Else
@@ -507,8 +507,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
 
                 Select Case actionBy
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
-                        Dim tmpQty As Decimal = CDec(Me.txtPricePerUnit.Text)
-                        selPrice = tmpQty
+                        selPrice = CDec(Me.txtPricePerUnit.Text)
                         Dim selTotalPrice As Decimal = objInv.CalculateMaterialTotalPrice(selAmount, selPrice, 0, False, 0)
 
                     Case Else
@@ -1212,7 +1211,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
             Else
                 '--Product Type
                 Dim extraParams As New Dictionary(Of String, Object)
-                extraParams.Add("@ExtraText1", extra_text1.ToString)
+                extraParams.Add("@ExtraText1", extra_text1)
                 ExecuteWithParameters("update docdetail set ExtraText1=@ExtraText1 where DocDetailID=" & docData.DocDetailList.Count & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, extraParams)
                 Return True
             End If
@@ -1270,32 +1269,32 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
 
             End Try
 
-            If objInv.AddDocDetailForRODocument(docData, materialId, CDec(0D - MaterialQtyByDate), UnitId, CDec(0D - MaterialCostByDate), 0D, 0D, 0, resultText) <> True Then
+            If objInv.AddDocDetailForRODocument(docData, materialId, 0D - MaterialQtyByDate, UnitId, 0D - MaterialCostByDate, 0D, 0D, 0, resultText) <> True Then
                 Return False
             Else
                 Dim dtMaxDocdetailID As New DataTable
                 dtMaxDocdetailID = objDB.List("SELECT MAX(docdetailid)as maxDocdetailID FROM docdetail WHERE DocumentID=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
-                objDB.sqlExecute("update docdetail set productnetprice=" & CDec(0D - MaterialNetPrice) & ",AdjustLinkGroup=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
+                objDB.sqlExecute("update docdetail set productnetprice=" & (0D - MaterialNetPrice) & ",AdjustLinkGroup=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
                 SelMaterialID = dtMaxDocdetailID.Rows(0).Item("maxDocdetailID")
 
-                If CDec(Amount) = 0D Then
+                If Amount = 0D Then
                     MaterialNetPrice = price
 
-                    divPrice = CDec(price) / 1D
+                    divPrice = price / 1D
                 Else
-                    divPrice = CDec(price) / CDec(Amount)
+                    divPrice = price / Amount
 
-                    MaterialNetPrice = (CDec(price) / Math.Abs(CDec(Amount))) * CDec(Amount)
+                    MaterialNetPrice = (price / Math.Abs(Amount)) * Amount
                 End If
 
 
-                If objInv.AddDocDetailForRODocument(docData, materialId, CDec(Amount), UnitId, CDec(divPrice), 0D, 0D, 0, resultText) <> True Then Return False
+                If objInv.AddDocDetailForRODocument(docData, materialId, Amount, UnitId, divPrice, 0D, 0D, 0, resultText) <> True Then Return False
 
                 dtMaxDocdetailID = objDB.List("SELECT MAX(docdetailid)as maxDocdetailID FROM docdetail WHERE DocumentID=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
                 Dim extraParams As New Dictionary(Of String, Object)
-                extraParams.Add("@ExtraText1", extra_text1.ToString)
-                extraParams.Add("@ExtraText2", extra_text2.ToString)
-                ExecuteWithParameters("update docdetail set productnetprice=" & CDec(MaterialNetPrice) & ",ExtraText1=@ExtraText1,ExtraText2=@ExtraText2,AdjustLinkGroup=" & SelMaterialID & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, extraParams)
+                extraParams.Add("@ExtraText1", extra_text1)
+                extraParams.Add("@ExtraText2", extra_text2)
+                ExecuteWithParameters("update docdetail set productnetprice=" & MaterialNetPrice & ",ExtraText1=@ExtraText1,ExtraText2=@ExtraText2,AdjustLinkGroup=" & SelMaterialID & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, extraParams)
                 Return True
 
             End If
@@ -1310,7 +1309,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                 Return False
             Else
                 Dim extraParams As New Dictionary(Of String, Object)
-                extraParams.Add("@ExtraText1", extra_text1.ToString)
+                extraParams.Add("@ExtraText1", extra_text1)
                 ExecuteWithParameters("update docdetail set ExtraText1=@ExtraText1 where DocDetailID=" & (indexList + 1) & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, extraParams)
                 Return True
             End If
@@ -1323,12 +1322,12 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
         If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) Then
             Dim MaterialNetPrice As Decimal = 0D
             Dim divPrice As Decimal = 0D
-            If CDec(Amount) = 0D Then
+            If Amount = 0D Then
                 MaterialNetPrice = price
-                divPrice = CDec(price) / 1D
+                divPrice = price / 1D
             Else
-                divPrice = CDec(price) / CDec(Amount)
-                MaterialNetPrice = (CDec(price) / Math.Abs(CDec(Amount))) * CDec(Amount)
+                divPrice = price / Amount
+                MaterialNetPrice = (price / Math.Abs(Amount)) * Amount
             End If
 
             If objInv.UpdateDocDetailForRODocument(docData, indexList, materialId, Amount, UnitId, divPrice, discountAmount, discountPercent, vatType, resultText) <> True Then
@@ -1368,10 +1367,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
 
         Call objInv.Material_GetMaterialByCode(searchCode, docData, materialList, resultText)
 
-
-        Dim listMaterialDetail_Date As List(Of ListMaterialDetail_Data) = materialList
-
-        Return listMaterialDetail_Date
+        Return materialList
     End Function
 
     Function StaffInfo(ByVal staffId As Integer) As String
