@@ -1224,7 +1224,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
     Function AddMaterialInDocDetial(ByVal materialId As Integer, ByVal OldAmount As Decimal, ByVal Amount As Decimal, ByVal UnitId As Integer, ByVal OldPrice As Decimal, ByVal price As Decimal, ByVal discountAmount As Decimal, ByVal discountPercent As Decimal, ByVal vatType As Integer, ByVal extra_text1 As String, ByVal extra_text2 As String, ByRef resultText As String) As Boolean
         If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), CInt(Request.QueryString("OldDocumentShopID")), CInt(Request.QueryString("OldDocumentID")), resultText) Then
 
-            Dim SelMaterialID As Integer = 0
+            Dim selAdjustLinkGroup As Integer = 0
             Dim d1 As DateTime
             Dim selDate As DateTime
 
@@ -1275,7 +1275,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                 Dim dtMaxDocdetailID As New DataTable
                 dtMaxDocdetailID = objDB.List("SELECT MAX(docdetailid)as maxDocdetailID FROM docdetail WHERE DocumentID=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
                 objDB.sqlExecute("update docdetail set productnetprice=" & (0D - MaterialNetPrice) & ",AdjustLinkGroup=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
-                SelMaterialID = dtMaxDocdetailID.Rows(0).Item("maxDocdetailID")
+                selAdjustLinkGroup = dtMaxDocdetailID.Rows(0).Item("maxDocdetailID")
 
                 If Amount = 0D Then
                     MaterialNetPrice = price
@@ -1294,7 +1294,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                 Dim extraParams As New Dictionary(Of String, Object)
                 extraParams.Add("@ExtraText1", extra_text1)
                 extraParams.Add("@ExtraText2", extra_text2)
-                ExecuteWithParameters("update docdetail set productnetprice=" & MaterialNetPrice & ",ExtraText1=@ExtraText1,ExtraText2=@ExtraText2,AdjustLinkGroup=" & SelMaterialID & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, extraParams)
+                ExecuteWithParameters("update docdetail set productnetprice=" & MaterialNetPrice & ",ExtraText1=@ExtraText1,ExtraText2=@ExtraText2,AdjustLinkGroup=" & selAdjustLinkGroup & " where DocDetailID=" & dtMaxDocdetailID.Rows(0).Item("maxDocdetailID") & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, extraParams)
                 Return True
 
             End If
@@ -1423,8 +1423,8 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
     End Function
 
     ' Purpose  : บันทึกเอกสาร
-    Function SaveDocument(ByVal inventoryID As Integer, ByVal toventoryID As Integer, ByVal DocumentDate As DateTime, ByVal note As String, ByVal invoiceNo As String, ByVal DueDate As DateTime, ByRef resultText As String) As Boolean
-        If objInv.SaveTransferOrRequestDocumentDataIntoDB(docData, inventoryID, toventoryID, DocumentDate, note, DueDate, invoiceNo, resultText) = True Then
+    Function SaveDocument(ByVal inventoryID As Integer, ByVal toInventoryID As Integer, ByVal DocumentDate As DateTime, ByVal note As String, ByVal invoiceNo As String, ByVal DueDate As DateTime, ByRef resultText As String) As Boolean
+        If objInv.SaveTransferOrRequestDocumentDataIntoDB(docData, inventoryID, toInventoryID, DocumentDate, note, DueDate, invoiceNo, resultText) = True Then
             Me.hdfDocumentID.Value = docData.DocumentID
             Me.hdfDocumentShopID.Value = docData.DocumentShopID
             Return True
@@ -1913,7 +1913,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                 If dtdetial.Rows.Count > 0 Then
                     For k As Integer = 0 To dtdetial.Rows.Count - 1
                         Dim dordercost As Decimal = 0D
-                        Dim dordername As Decimal = 0D
+                        Dim dorderamount As Decimal = 0D
                         Dim dnetprice As Decimal = 0D
                         Dim ddamount As Decimal = 0D
 
@@ -1922,7 +1922,7 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                         rowid = dtcounting.Select(myFilter)
                         If rowid.GetUpperBound(0) >= 0 Then
 
-                            dordername = CDec(rowid(0)("productamount"))
+                            dorderamount = CDec(rowid(0)("productamount"))
                             dordercost = CDec(rowid(0)("productpriceperunit"))
 
                             ddamount = CDec(rowid(0)("unitsmallamount"))
@@ -1933,9 +1933,9 @@ Public Class Inventory_AddReduceMonthlyStockAndCost_New
                         insertParams.Add(unitNameParam, dtdetial.Rows(k).Item("unitname").ToString())
                         If k = 0 Then
                             sqlUpdate.Append("INSERT INTO docdetail(docdetailid,documentid,shopid,productid,productunit,productamount,productpriceperunit,producttaxtype,unitname,unitsmallamount,unitid,productnetprice,adjustlinkgroup)")
-                            sqlUpdate.Append("VALUES(" & dtdetial.Rows(k).Item("docdetailid") & "," & dtdetial.Rows(k).Item("documentid") & "," & dtdetial.Rows(k).Item("shopid") & "," & dtdetial.Rows(k).Item("productid") & "," & dtdetial.Rows(k).Item("productunit") & "," & -dordername & "," & -dordercost & "," & dtdetial.Rows(k).Item("producttaxtype") & "," & unitNameParam & "," & -ddamount & "," & dtdetial.Rows(k).Item("unitid") & "," & -dnetprice & "," & dtdetial.Rows(k).Item("adjustlinkgroup") & ")")
+                            sqlUpdate.Append("VALUES(" & dtdetial.Rows(k).Item("docdetailid") & "," & dtdetial.Rows(k).Item("documentid") & "," & dtdetial.Rows(k).Item("shopid") & "," & dtdetial.Rows(k).Item("productid") & "," & dtdetial.Rows(k).Item("productunit") & "," & -dorderamount & "," & -dordercost & "," & dtdetial.Rows(k).Item("producttaxtype") & "," & unitNameParam & "," & -ddamount & "," & dtdetial.Rows(k).Item("unitid") & "," & -dnetprice & "," & dtdetial.Rows(k).Item("adjustlinkgroup") & ")")
                         Else
-                            sqlUpdate.Append(",(" & dtdetial.Rows(k).Item("docdetailid") & "," & dtdetial.Rows(k).Item("documentid") & "," & dtdetial.Rows(k).Item("shopid") & "," & dtdetial.Rows(k).Item("productid") & "," & dtdetial.Rows(k).Item("productunit") & "," & -dordername & "," & -dordercost & "," & dtdetial.Rows(k).Item("producttaxtype") & "," & unitNameParam & "," & -ddamount & "," & dtdetial.Rows(k).Item("unitid") & "," & -dnetprice & "," & dtdetial.Rows(k).Item("adjustlinkgroup") & ")")
+                            sqlUpdate.Append(",(" & dtdetial.Rows(k).Item("docdetailid") & "," & dtdetial.Rows(k).Item("documentid") & "," & dtdetial.Rows(k).Item("shopid") & "," & dtdetial.Rows(k).Item("productid") & "," & dtdetial.Rows(k).Item("productunit") & "," & -dorderamount & "," & -dordercost & "," & dtdetial.Rows(k).Item("producttaxtype") & "," & unitNameParam & "," & -ddamount & "," & dtdetial.Rows(k).Item("unitid") & "," & -dnetprice & "," & dtdetial.Rows(k).Item("adjustlinkgroup") & ")")
                         End If
 
                     Next
